@@ -135,7 +135,7 @@ Public Class MFIML
             ' Only the login exchange uses Encryption and Decryption. All traffic after it goes
             ' through Compression and DeCompression.
             Dim lClientAccept As String = lCommunication.Decryption(lRemoteReadStream.ReadLine().ToString)
-            FileWrite(lLOG, lClientMessage.ToString, 3)
+            FileWrite(lLOG, lClientAccept, 3)
             ' The first four characters of the decrypted reply decide acceptance, and the rest is
             ' shown as the status text. Only a reply not starting with "1901" returns False, and
             ' that stops the listener and receive thread from starting.
