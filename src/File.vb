@@ -49,6 +49,8 @@ Public Class File
             Loop
             ReadParameters = lreturn
         Catch ex As Exception
+        Finally
+            If Not sr Is Nothing Then sr.Close()
         End Try
     End Function
 

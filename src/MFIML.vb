@@ -80,6 +80,7 @@ Public Class MFIML
                 lRemoteReadStream = New StreamReader(lNetworkStreamRemote)
                 lRemoteWriteStream = New StreamWriter(lNetworkStreamRemote)
                 If Not ValidateIMLSettings() Then
+                    lTCPClientRemote.Close()
                     Exit Sub
                 End If
                 lThread = New Thread(AddressOf StartListener)
@@ -137,8 +138,8 @@ Public Class MFIML
             Dim lClientAccept As String = lCommunication.Decryption(lRemoteReadStream.ReadLine().ToString)
             FileWrite(lLOG, lClientAccept, 3)
             ' The first four characters of the decrypted reply decide acceptance, and the rest is
-            ' shown as the status text. Only a reply not starting with "1901" returns False, and
-            ' that stops the listener and receive thread from starting.
+            ' shown as the status text. A reply not starting with "1901", or a missing or short
+            ' reply, returns False, and that stops the listener and receive thread from starting.
             If lClientAccept.Substring(0, 4) = "1901" Then
                 UpdateStatusMess(lClientAccept.Substring(4, lClientAccept.Length - 4), "1")
             Else
@@ -148,6 +149,7 @@ Public Class MFIML
             End If
         Catch ex As Exception
             FileWrite(lERROR, ex.Message.ToString, Nothing)
+            Return False
         End Try
         Return True
     End Function
@@ -155,17 +157,20 @@ Public Class MFIML
     Private Sub ProcessReceiveMessageFormRemote()
         Dim lServerData As String = ""
         Dim lScrip() As String
-        Dim lConnected As Boolean = True
         While lStopRemote
             Try
                 lConnected = True
-                lServerData = lCommunication.DeCompression(lRemoteReadStream.ReadLine)
+                lServerData = lRemoteReadStream.ReadLine
+                ' Nothing means the remote closed the connection. Closing this end makes the next
+                ' read fail, and the Catch below then reports the remote as disconnected.
+                If lServerData Is Nothing Then lTCPClientRemote.Close()
+                lServerData = lCommunication.DeCompression(lServerData)
                 If lServerData <> Nothing Then
                     FileWrite(lLOG, lServerData, 3)
                     ' Every message is split on "|". When the first field is "1500" the second
                     ' field is also shown as news, but the message is still passed on and counted.
                     lScrip = lServerData.Split("|")
-                    If lScrip(0) = "1500" Then
+                    If lScrip(0) = "1500" And lScrip.Length > 1 Then
                         UpdateNEWSFeed(lScrip(1), "2")
                     End If
                     SendToCTCL(lServerData)
@@ -176,8 +181,8 @@ Public Class MFIML
                     If Not lTCPClientRemote.Connected Then
                         lTCPCListner.Stop()
                         UpdateStatusMess("Disconnected from Remote Machine" & vbNewLine & "Check the Connectivity And Restart IML", "2")
-                        ' This lConnected is local to the method and hides the field. Setting it
-                        ' False ends only this receive loop, not the accept loop in StartListener.
+                        ' Setting lConnected False ends this receive loop and the accept loop in
+                        ' StartListener.
                         lConnected = False
                     End If
                 Catch ex1 As Exception
@@ -254,9 +259,10 @@ Public Class MFIML
             Dim lClientData As String = ""
             While lConnected And lStopLocal
                 lClientData = lLocalReadStream.ReadLine
-                ' Both sides of Or are evaluated. An empty line takes the Else branch and drops
-                ' the client, while a line of spaces is still forwarded.
-                If lClientData <> Nothing Or lClientData.Trim <> "" Then
+                ' Both sides of Or are evaluated. An empty line, or Nothing when the client has
+                ' closed, takes the Else branch and drops the client, while a line of spaces is
+                ' still forwarded.
+                If lClientData <> Nothing Or Trim(lClientData) <> "" Then
                     FileWrite(lLOG, lClientData, 1)
                     ProcessSendMessageForRemote(lClientData)
                 Else
@@ -315,6 +321,8 @@ Public Class MFIML
     End Sub
     'Function is used for Sending message to Local machine(CTCL)
     Private Sub SendToCTCL(ByVal pClientData As Object)
+        ' Until the first CTCL connects there is no stream, and the message goes to no CTCL.
+        If lLocalWriteStream Is Nothing Then Exit Sub
         lLocalWriteStream.WriteLine(pClientData)
         lLocalWriteStream.Flush()
         FileWrite(lLOG, CStr(pClientData), 4)
