@@ -50,7 +50,9 @@ Public Class File
             ReadParameters = lreturn
         Catch ex As Exception
         Finally
-            If Not sr Is Nothing Then sr.Close()
+            If Not sr Is Nothing Then
+                sr.Close()
+            End If
         End Try
     End Function
 

@@ -163,7 +163,9 @@ Public Class MFIML
                 lServerData = lRemoteReadStream.ReadLine
                 ' Nothing means the remote closed the connection. Closing this end makes the next
                 ' read fail, and the Catch below then reports the remote as disconnected.
-                If lServerData Is Nothing Then lTCPClientRemote.Close()
+                If lServerData Is Nothing Then
+                    lTCPClientRemote.Close()
+                End If
                 lServerData = lCommunication.DeCompression(lServerData)
                 If lServerData <> Nothing Then
                     FileWrite(lLOG, lServerData, 3)
@@ -322,7 +324,9 @@ Public Class MFIML
     'Function is used for Sending message to Local machine(CTCL)
     Private Sub SendToCTCL(ByVal pClientData As Object)
         ' Until the first CTCL connects there is no stream, and the message goes to no CTCL.
-        If lLocalWriteStream Is Nothing Then Exit Sub
+        If lLocalWriteStream Is Nothing Then
+            Exit Sub
+        End If
         lLocalWriteStream.WriteLine(pClientData)
         lLocalWriteStream.Flush()
         FileWrite(lLOG, CStr(pClientData), 4)
