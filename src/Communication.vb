@@ -8,12 +8,9 @@ Public Class Communication
         ' Any value other than Y, in any case, returns the text unchanged, as does a missing
         ' setting or an unreadable settings file.
         If UCase(lFile.ReadParameters("DATAHEADER")) = "Y" Then
-            Dim lMessage As String
-            lMessage = pMessage
             Dim lCompressor As Simplicit.Net.Lzo.LZOCompressor = New Simplicit.Net.Lzo.LZOCompressor()
             ' Encoding.Default is the system ANSI code page, so both ends need the same code page.
             Dim lCompressed As Byte() = lCompressor.Compress(System.Text.Encoding.Default.GetBytes(pMessage))
-            Dim lCompressedString As String = Convert.ToBase64String(lCompressed)
             Return Convert.ToBase64String(lCompressed)
         Else
             Return pMessage
