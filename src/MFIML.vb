@@ -94,7 +94,7 @@ Public Class MFIML
         Catch ex As SocketException
             UpdateStatusMess("Connectivity Is Not Available For Remote" & vbNewLine & "Server, Check the Connectivity And Restart IML", "2")
             UpdateCTCLStatusMess("Connectivity For CTCL Will Be Not Available " & vbNewLine & "Due To Unavailability Of Remote Server", "2")
-            FileWrite(lERROR, ex.Message.ToString(), Nothing)
+            FileWrite(lERROR, ex.Message, Nothing)
         End Try
     End Sub
 
@@ -148,7 +148,7 @@ Public Class MFIML
                 Return False
             End If
         Catch ex As Exception
-            FileWrite(lERROR, ex.Message.ToString, Nothing)
+            FileWrite(lERROR, ex.Message, Nothing)
             Return False
         End Try
         Return True
@@ -243,7 +243,7 @@ Public Class MFIML
                 End Try
             End While
         Catch ex As Exception
-            FileWrite(lERROR, ex.Message.ToString, Nothing)
+            FileWrite(lERROR, ex.Message, Nothing)
         End Try
     End Sub
     'Function is used for Sending Message to the remote server
@@ -297,7 +297,7 @@ Public Class MFIML
             Catch ex1 As Exception
                 FileWrite(lERROR, "09:-" & ex1.ToString, Nothing)
             End Try
-            FileWrite(lERROR, "10:-" & ex.Message.ToString, Nothing)
+            FileWrite(lERROR, "10:-" & ex.Message, Nothing)
         End Try
     End Sub
 #End Region
@@ -342,24 +342,24 @@ Public Class MFIML
         If Len(lbl_cnt.Text) > 0 Then
             lbl_cnt.Text = CStr(Integer.Parse(lbl_cnt.Text) + 1)
         Else
-            lbl_cnt.Text = CStr(1)
+            lbl_cnt.Text = "1"
         End If
     End Sub
 
     Public Sub UPDATE_ERRORLOG(ByVal lErrorMessage As String)
-        lFile.WriteInFile(lErrorFile, lErrorMessage.ToString)
+        lFile.WriteInFile(lErrorFile, lErrorMessage)
     End Sub
 
     Public Sub UPDATE_MESSLOG(ByVal lMess As String, ByVal lFileType As Integer)
         ' Any other kind, such as 0, writes nothing.
         If lFileType = 1 Then
-            lFile.WriteInFile(lCTCLReceiveFile, lMess.ToString)
+            lFile.WriteInFile(lCTCLReceiveFile, lMess)
         ElseIf lFileType = 2 Then
-            lFile.WriteInFile(lRemoteSendFile, lMess.ToString)
+            lFile.WriteInFile(lRemoteSendFile, lMess)
         ElseIf lFileType = 3 Then
-            lFile.WriteInFile(lRemoteReceiveFile, lMess.ToString)
+            lFile.WriteInFile(lRemoteReceiveFile, lMess)
         ElseIf lFileType = 4 Then
-            lFile.WriteInFile(lCTCLSendFile, lMess.ToString)
+            lFile.WriteInFile(lCTCLSendFile, lMess)
         End If
     End Sub
 
