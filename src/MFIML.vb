@@ -10,8 +10,8 @@ Public Class MFIML
     Dim lThreadProcess As Thread
     Dim lRemoteThreadProcess As Thread
     Dim lConnected As Boolean = True
-    Dim lStopLocal As Boolean = False
-    Dim lStopRemote As Boolean = False
+    Dim lRunLocal As Boolean = False
+    Dim lRunRemote As Boolean = False
     Dim lLocalWriteStream As StreamWriter
     Dim lLocalReadStream As StreamReader
     Dim lRemoteWriteStream As StreamWriter
@@ -73,9 +73,9 @@ Public Class MFIML
             lServerPort = lFile.ReadParameters("REMOTESERVERPORT")
             lTCPClientRemote.Connect(lServerIp, CInt(lServerPort))
             If lTCPClientRemote.Connected Then
-                ' lStopRemote works as a run flag. The remote receive loop runs, and local
-                ' messages are forwarded, only while it is True.
-                lStopRemote = True
+                ' The remote receive loop runs, and local messages are forwarded, only while
+                ' lRunRemote is True.
+                lRunRemote = True
                 lNetworkStreamRemote = lTCPClientRemote.GetStream
                 lRemoteReadStream = New StreamReader(lNetworkStreamRemote)
                 lRemoteWriteStream = New StreamWriter(lNetworkStreamRemote)
@@ -157,7 +157,7 @@ Public Class MFIML
     Private Sub ProcessReceiveMessageFormRemote()
         Dim lServerData As String = ""
         Dim lScrip() As String
-        While lStopRemote
+        While lRunRemote
             Try
                 lConnected = True
                 lServerData = lRemoteReadStream.ReadLine
@@ -230,7 +230,7 @@ Public Class MFIML
                     lTCPClientLocal = lTCPCListner.AcceptSocket()
                     lTCPClientLocal.NoDelay = True
                     UpdateCTCLStatusMess("Connected to CTCL.", "1")
-                    lStopLocal = True
+                    lRunLocal = True
                     lNetworkStreamLocal = New NetworkStream(lTCPClientLocal)
                     lLocalReadStream = New StreamReader(lNetworkStreamLocal)
                     lLocalWriteStream = New StreamWriter(lNetworkStreamLocal)
@@ -248,8 +248,8 @@ Public Class MFIML
     End Sub
     'Function is used for Sending Message to the remote server
     Private Sub ProcessSendMessageForRemote(ByVal pClientData As Object)
-        ' While lStopRemote is False the message is not sent anywhere.
-        If lStopRemote Then
+        ' While lRunRemote is False the message is not sent anywhere.
+        If lRunRemote Then
             PushData(CType(pClientData, String))
         Else
 
@@ -259,7 +259,7 @@ Public Class MFIML
     Private Sub ReceiveFromLocal()
         Try
             Dim lClientData As String = ""
-            While lConnected And lStopLocal
+            While lConnected And lRunLocal
                 lClientData = lLocalReadStream.ReadLine
                 ' Both sides of Or are evaluated. An empty line, or Nothing when the client has
                 ' closed, takes the Else branch and drops the client, while a line of spaces is
@@ -268,7 +268,7 @@ Public Class MFIML
                     FileWrite(lLOG, lClientData, 1)
                     ProcessSendMessageForRemote(lClientData)
                 Else
-                    lStopLocal = False
+                    lRunLocal = False
                     Try
                         If lTCPClientLocal.Connected Then
                             lTCPClientLocal.Close()
@@ -284,7 +284,7 @@ Public Class MFIML
                 End If
             End While
         Catch ex As Exception
-            lStopLocal = False
+            lRunLocal = False
             Try
                 If lTCPClientLocal.Connected Then
                     lTCPClientLocal.Close()
