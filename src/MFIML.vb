@@ -36,7 +36,7 @@ Public Class MFIML
     Delegate Sub NEWSFEEDUPDATE(ByVal lStatusMess As String, ByVal lColorCode As String)
     Delegate Sub ERRORLOG(ByVal lErrorMess As String)
     Delegate Sub MESSLOG(ByVal lMess As String, ByVal lFileType As Integer)
-    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub MFIML_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim lThreadProcess As Thread
         lbl_RemoteStatus.Visible = False
         Me.Location = New Point(0, 0)
